@@ -441,16 +441,16 @@ Partial Public Class FireDiagram
     End Sub
 
     Private Sub FireExchangerDiagram1_ConvertLength(ByVal eventSender As System.Object, ByVal eventArgs As FireExchangerDiagram.ConvertLengthEventArgs) Handles fireExchangerDiagram.ConvertLength
-        Dim OutputUnits_Renamed As String
+        Dim sOutputUnits As String
 
         ' Output unit 2 gives inches. Any other value gives millimetres.
         Select Case eventArgs.OutputUnits
             Case 2
-                OutputUnits_Renamed = "in"
+                sOutputUnits = "in"
             Case Else
-                OutputUnits_Renamed = "mm"
+                sOutputUnits = "mm"
         End Select
-        eventArgs.sValue = ConvertValue("LengthShort", eventArgs.Length, OutputUnits_Renamed)
+        eventArgs.sValue = ConvertValue("LengthShort", eventArgs.Length, sOutputUnits)
     End Sub
 
     Private Sub FireExchangerDiagram1_ExcelEnabled(ByVal eventSender As System.Object, ByVal eventArgs As FireExchangerDiagram.ExcelEnabledEventArgs) Handles fireExchangerDiagram.ExcelEnabled
