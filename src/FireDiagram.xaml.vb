@@ -302,8 +302,6 @@ Partial Public Class FireDiagram
                 With FireExchangerDiagram1
                     .DrawingName = m_DrawingName   'Convection Bank Layout
                     .NumberOfConvectionBanks = mApp.Scalars("Fbox_NumCbanks").ValuePureSI
-                    .DrawingName = m_DrawingName   'Convection Bank Layout
-                    .NumberOfConvectionBanks = mApp.Scalars("Fbox_NumCbanks").ValuePureSI
                     ' Banks are numbered from 1. With zero banks the loop does not run.
                     For nPage = 1 To .NumberOfConvectionBanks
                         .BankStreamNumber(nPage) = mApp.Arrays("Cbank_Stream").ValuesPureSI(nPage)
