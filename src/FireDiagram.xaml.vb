@@ -192,9 +192,7 @@ Partial Public Class FireDiagram
                     nNumTubeGroupes = mApp.Scalars("FBrow_NumTubeGroups").ValuePureSI + mApp.Scalars("FBroof_NumTubeGroups").ValuePureSI
                     For nTube = 1 To nNumTubeGroupes
                         If mApp.Arrays("FBtube_Location").ValuesPureSI(nTube) <> e_TubeLocation.Roof Then
-                            Dim nPosition As Short
-                            nPosition = mApp.Arrays("FBtube_NumSeries").ValuesPureSI(nTube)
-                            For nPath = 1 To nPosition
+                            For nPath = 1 To mApp.Arrays("FBtube_NumSeries").ValuesPureSI(nTube)
                                 If .FlowDirection = 0 Then
                                     nTubeCount += 1
                                 End If
@@ -482,7 +480,6 @@ Partial Public Class FireDiagram
 
     Public Sub mnuSaveAs_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuSaveAs.Click
 
-        Dim eResult As Integer
         Dim drawingType As FireExchangerDiagram.eDrawingType
 
         Dim dialog As New Microsoft.Win32.SaveFileDialog()
@@ -535,7 +532,7 @@ Partial Public Class FireDiagram
                 End If
 
 
-                eResult = FireExchangerDiagram1.SavePictureAs(drawingType, dialog.FileName)
+                FireExchangerDiagram1.SavePictureAs(drawingType, dialog.FileName)
             Catch exc As Exception
                 MessageBox.Show(exc.Message)
             End Try
@@ -600,19 +597,16 @@ Partial Public Class FireDiagram
     ''' </summary>
     Private Function ConvertValue(ByRef sType As String, ByRef vValue As Single, ByRef OutputUnits As String) As String
         Dim uom As ATVInterfacesVB.IATVUOMCls
-        Dim sLabel As String
         Dim vResult As Single
 
-        uom = CType(mApp.ATVService.GetUom(sType), ATVInterfacesVB.IATVUOMCls)
+        uom = mApp.ATVService.GetUom(sType)
 
         With uom
 
             vResult = .ConvertUnit(vValue, .DefaultUOM, .GetUOMIndex(OutputUnits))
-            sLabel = .Trim_Renamed(vResult, .GetUOMIndex(OutputUnits)) & " " & .GetUomString(OutputUnits)
+            ConvertValue = .Trim_Renamed(vResult, .GetUOMIndex(OutputUnits)) & " " & .GetUomString(OutputUnits)
 
         End With
-
-        ConvertValue = sLabel
     End Function
     Public Function CopyDrawingToClipboard() As Integer
 
