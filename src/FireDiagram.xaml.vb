@@ -66,8 +66,8 @@ Partial Public Class FireDiagram
     End Sub
 
     Public Sub Refresh()
-        Dim nPage As Short
-        Dim nTube, nPath As Short
+        Dim nBank As Short
+        Dim nTubeGroup, nTubeInGroup As Short
         Dim nTubeCount As Short
 
         ' When the startup mode is above 2, Save As and Print are disabled. This runs on every
@@ -170,13 +170,13 @@ Partial Public Class FireDiagram
                     .FlowDirection = mApp.Scalars("FBrow_FlowDirection").ValuePureSI - 1
                     nTubeCount = 0
                     ' Roof groups are skipped in this count because roof tubes get their own
-                    ' index, nRow, in the loop below.
+                    ' index, nRoofTube, in the loop below.
                     If .FlowDirection = 1 Then
                         Dim nNumTubeGroups As Short
                         nNumTubeGroups = mApp.Scalars("FBrow_NumTubeGroups").ValuePureSI + mApp.Scalars("FBroof_NumTubeGroups").ValuePureSI
-                        For nTube = 1 To nNumTubeGroups
-                            If mApp.Arrays("FBtube_Location").ValuesPureSI(nTube) <> e_TubeLocation.Roof Then
-                                nTubeCount += mApp.Arrays("FBtube_NumSeries").ValuesPureSI(nTube)
+                        For nTubeGroup = 1 To nNumTubeGroups
+                            If mApp.Arrays("FBtube_Location").ValuesPureSI(nTubeGroup) <> e_TubeLocation.Roof Then
+                                nTubeCount += mApp.Arrays("FBtube_NumSeries").ValuesPureSI(nTubeGroup)
                             End If
                         Next
                         ' For reverse flow, the index starts one past the total number of non-roof
@@ -186,13 +186,13 @@ Partial Public Class FireDiagram
                         nTubeCount += 1
                     End If
 
-                    Dim nRow As Short
-                    nRow = 0
+                    Dim nRoofTube As Short
+                    nRoofTube = 0
                     Dim nNumTubeGroupes As Short
                     nNumTubeGroupes = mApp.Scalars("FBrow_NumTubeGroups").ValuePureSI + mApp.Scalars("FBroof_NumTubeGroups").ValuePureSI
-                    For nTube = 1 To nNumTubeGroupes
-                        If mApp.Arrays("FBtube_Location").ValuesPureSI(nTube) <> e_TubeLocation.Roof Then
-                            For nPath = 1 To mApp.Arrays("FBtube_NumSeries").ValuesPureSI(nTube)
+                    For nTubeGroup = 1 To nNumTubeGroupes
+                        If mApp.Arrays("FBtube_Location").ValuesPureSI(nTubeGroup) <> e_TubeLocation.Roof Then
+                            For nTubeInGroup = 1 To mApp.Arrays("FBtube_NumSeries").ValuesPureSI(nTubeGroup)
                                 If .FlowDirection = 0 Then
                                     nTubeCount += 1
                                 End If
@@ -200,27 +200,27 @@ Partial Public Class FireDiagram
                                     nTubeCount -= 1
                                 End If
 
-                                .TubeDiameter(nTubeCount) = mApp.Arrays("FBtube_OutsideDiameter").ValuesPureSI(nTube)
+                                .TubeDiameter(nTubeCount) = mApp.Arrays("FBtube_OutsideDiameter").ValuesPureSI(nTubeGroup)
 
                                 If .PathLayout = e_PassLayout.DoublePass Then
                                     ' Double-pass separation is scaled by NumberOfPaths, so every
                                     ' NumberOfPaths assignment above must run before this loop.
                                     ' For example, 2 paths with a separation of 0.3 give 0.6.
-                                    .TubeSeparation(nTubeCount) = .NumberOfPaths * mApp.Arrays("FBtube_Separation").ValuesPureSI(nTube)
+                                    .TubeSeparation(nTubeCount) = .NumberOfPaths * mApp.Arrays("FBtube_Separation").ValuesPureSI(nTubeGroup)
                                 Else
-                                    .TubeSeparation(nTubeCount) = mApp.Arrays("FBtube_Separation").ValuesPureSI(nTube)
+                                    .TubeSeparation(nTubeCount) = mApp.Arrays("FBtube_Separation").ValuesPureSI(nTubeGroup)
                                 End If
                             Next
                         Else
                             ' Roof tube indices run from 1 and continue across all roof groups, in
                             ' group order.
-                            For nPath = 1 To mApp.Arrays("FBtube_NumSeries").ValuesPureSI(nTube)
-                                nRow += 1
-                                .RoofTubeDiameter(nRow) = mApp.Arrays("FBtube_OutsideDiameter").ValuesPureSI(nTube)
+                            For nTubeInGroup = 1 To mApp.Arrays("FBtube_NumSeries").ValuesPureSI(nTubeGroup)
+                                nRoofTube += 1
+                                .RoofTubeDiameter(nRoofTube) = mApp.Arrays("FBtube_OutsideDiameter").ValuesPureSI(nTubeGroup)
                                 If .PathLayout = e_PassLayout.DoublePass Then
-                                    .RoofTubeSeparation(nRow) = .NumberOfPaths * mApp.Arrays("FBtube_Separation").ValuesPureSI(nTube)
+                                    .RoofTubeSeparation(nRoofTube) = .NumberOfPaths * mApp.Arrays("FBtube_Separation").ValuesPureSI(nTubeGroup)
                                 Else
-                                    .RoofTubeSeparation(nRow) = mApp.Arrays("FBtube_Separation").ValuesPureSI(nTube)
+                                    .RoofTubeSeparation(nRoofTube) = mApp.Arrays("FBtube_Separation").ValuesPureSI(nTubeGroup)
                                 End If
                             Next
                         End If
@@ -252,7 +252,7 @@ Partial Public Class FireDiagram
                     End If
                     .DrawingName = m_DrawingName    'FIRE_tube_Layout drawing
                     Dim nCbTubeGroup As Short
-                    Dim nPassLayout, nPasses, nTubesPerPath As Short
+                    Dim nPathsInRow, nRows, nTubesPerPath As Short
                     Dim dTubePitch, dOutsideDiam, dTubeLayout, dlongitudinalPitch, dtransversePitch As Single
 
                     nCbTubeGroup = mApp.Arrays("Cbank_TubeNumber").ValuesPureSI(m_ConvectionBank)
@@ -261,8 +261,8 @@ Partial Public Class FireDiagram
                     ' The outside diameter is indexed by the tube group number read from the bank,
                     ' not by the bank number.
                     dOutsideDiam = mApp.Arrays("CBtube_OutsideDiameter").ValuesPureSI(nCbTubeGroup)
-                    nPassLayout = mApp.Arrays("Cbank_NumPathsInRow").ValuesPureSI(m_ConvectionBank)
-                    nPasses = mApp.Arrays("Cbank_NumRows").ValuesPureSI(m_ConvectionBank)
+                    nPathsInRow = mApp.Arrays("Cbank_NumPathsInRow").ValuesPureSI(m_ConvectionBank)
+                    nRows = mApp.Arrays("Cbank_NumRows").ValuesPureSI(m_ConvectionBank)
                     nTubesPerPath = mApp.Arrays("Cbank_NumTubesInPathInRow").ValuesPureSI(m_ConvectionBank)
                     dtransversePitch = mApp.Arrays("CBtube_PitchInRow").ValuesPureSI(m_ConvectionBank)
                     dlongitudinalPitch = mApp.Arrays("CBtube_RowPitch").ValuesPureSI(m_ConvectionBank)
@@ -270,8 +270,8 @@ Partial Public Class FireDiagram
                     .TubePitch = dTubePitch
                     .TubeLayout = dTubeLayout
                     .TubeOutsideDiameter = dOutsideDiam
-                    .NumberOfPaths = nPassLayout
-                    .NumberOfRows = nPasses
+                    .NumberOfPaths = nPathsInRow
+                    .NumberOfRows = nRows
                     .NumberOfTubesPerPath = nTubesPerPath
 
 
@@ -301,19 +301,19 @@ Partial Public Class FireDiagram
                     .DrawingName = m_DrawingName   'Convection Bank Layout
                     .NumberOfConvectionBanks = mApp.Scalars("Fbox_NumCbanks").ValuePureSI
                     ' Banks are numbered from 1. With zero banks the loop does not run.
-                    For nPage = 1 To .NumberOfConvectionBanks
-                        .BankStreamNumber(nPage) = mApp.Arrays("Cbank_Stream").ValuesPureSI(nPage)
+                    For nBank = 1 To .NumberOfConvectionBanks
+                        .BankStreamNumber(nBank) = mApp.Arrays("Cbank_Stream").ValuesPureSI(nBank)
                         ' The stream name is looked up through the stream number stored on the
                         ' previous line, so that line must come first.
-                        .BankStreamName(nPage) = mApp.Arrays("Strm_Name").szValuesPureSI(.BankStreamNumber(nPage))
+                        .BankStreamName(nBank) = mApp.Arrays("Strm_Name").szValuesPureSI(.BankStreamNumber(nBank))
 
-                        .BankStreamInflowFrom(nPage) = mApp.Arrays("Cbank_FlowHistory").ValuesPureSI(nPage)
-                        .BankStreamOutflowTo(nPage) = mApp.Arrays("Cbank_StreamOutflowTo").ValuesPureSI(nPage)
-                        .BankStreamFlowDirection(nPage) = mApp.Arrays("Cbank_OverallFlowDirection").ValuesPureSI(nPage)
-                        .BankStreamRows(nPage) = mApp.Arrays("Cbank_NumRows").ValuesPureSI(nPage)
+                        .BankStreamInflowFrom(nBank) = mApp.Arrays("Cbank_FlowHistory").ValuesPureSI(nBank)
+                        .BankStreamOutflowTo(nBank) = mApp.Arrays("Cbank_StreamOutflowTo").ValuesPureSI(nBank)
+                        .BankStreamFlowDirection(nBank) = mApp.Arrays("Cbank_OverallFlowDirection").ValuesPureSI(nBank)
+                        .BankStreamRows(nBank) = mApp.Arrays("Cbank_NumRows").ValuesPureSI(nBank)
                         ' Total tubes are rows times paths per row times tubes per path in a row.
                         ' For example, 4 × 2 × 6 = 48.
-                        .BankStreamTubes(nPage) = mApp.Arrays("Cbank_NumRows").ValuesPureSI(nPage) * mApp.Arrays("Cbank_NumPathsInRow").ValuesPureSI(nPage) * mApp.Arrays("Cbank_NumTubesInPathInRow").ValuesPureSI(nPage)
+                        .BankStreamTubes(nBank) = mApp.Arrays("Cbank_NumRows").ValuesPureSI(nBank) * mApp.Arrays("Cbank_NumPathsInRow").ValuesPureSI(nBank) * mApp.Arrays("Cbank_NumTubesInPathInRow").ValuesPureSI(nBank)
                     Next
                     .TubeRowLayout = mApp.Scalars("Fbox_TubeRowLayout").ValuePureSI - 1
                     .NumberOfFireboxes = mApp.Scalars("Fbox_NumFireboxesInDrawing").ValuePureSI
@@ -542,15 +542,15 @@ Partial Public Class FireDiagram
     End Sub
 
     Public Function GetBottom(ByRef nTop As Integer) As Integer
-        Dim PictureWidth As Integer
+        Dim PictureHeight As Integer
 
         ' Any nonzero hMf counts as True.
         If FireExchangerDiagram1.hMf Then
             'hMf is 0 if the control hasn't talked to the engine since its first loaded.
-            PictureWidth = FireExchangerDiagram1.PreferredAspectRatio * 10757
+            PictureHeight = FireExchangerDiagram1.PreferredAspectRatio * 10757
             ' For example, a ratio of 0.4 gives 4302.8, which is stored as 4303. With nTop at 100
             ' the result is 4403.
-            GetBottom = nTop + PictureWidth
+            GetBottom = nTop + PictureHeight
         Else 'Until data is sent to the control, this value needs to be something that
             'will avoid overlapping the table on the next page below it.
             GetBottom = -1
